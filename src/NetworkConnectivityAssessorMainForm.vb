@@ -467,16 +467,20 @@ Public Class NetworkConnectivityAssessorMainForm
 		Dim bData28XXXComplete As Boolean = False
 		Dim bAnalyticsComplete As Boolean = False
 
+		' An appSettings entry keyed by the address points its data-port checks at another host.
+		Dim sHost As String = System.Configuration.ConfigurationManager.AppSettings(sIP)
+		If sHost Is Nothing Then sHost = sIP
+
 		tbResults.Text &= vbCrLf & "Checking data services for " & sIP & vbCrLf
 
 		tbResults.Text &= "Checking data services through port 443" & vbCrLf
-		bDataComplete = SocketExists(sIP, 443, True)
+		bDataComplete = SocketExists(sHost, 443, True)
 
 		tbResults.Text &= "Checking data services through extended port 28903" & vbCrLf
-		bData28XXXComplete = SocketExists(sIP, 28903, True)
+		bData28XXXComplete = SocketExists(sHost, 28903, True)
 
 		tbResults.Text &= "Checking analytic services through extended port 28906" & vbCrLf
-		bAnalyticsComplete = SocketExists(sIP, 28906, True)
+		bAnalyticsComplete = SocketExists(sHost, 28906, True)
 
 		If bDataComplete And bData28XXXComplete Then
 			tbResults.Text &= "Data services available for " & sIP & " through port 443 and 28903. "
