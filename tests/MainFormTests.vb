@@ -13,8 +13,14 @@ Public Class MainFormTests
 		Environment.SetEnvironmentVariable("http_proxy", "http://" & StandInProxy)
 	End Sub
 
+	''' <summary>
+	''' This makes the form as the program's start does, through My.Application's OnCreateMainForm.
+	''' </summary>
 	Private Shared Function OpenForm() As Form
-		Dim form As New NetworkConnectivityAssessorMainForm()
+		Dim start As Type = GetType(NetworkConnectivityAssessorMainForm).Assembly.GetType("SANetworkAssessor.My.MyApplication")
+		Dim application As Object = Activator.CreateInstance(start, True)
+		start.GetMethod("OnCreateMainForm", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(application, Nothing)
+		Dim form As Form = CType(start.GetProperty("MainForm", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(application), Form)
 		form.Show()
 		Return form
 	End Function
