@@ -301,12 +301,13 @@ Public Class NetworkConnectivityAssessorMainForm
 			'*****************************************
 			Try
 				tbResults.Text &= vbCrLf & "Checking reporting services" & vbCrLf
-				tbResults.Text &= "http://rs014.reports.fabrikam.example/reportserver" & vbCrLf
+				tbResults.Text &= "https://rs014.reports.fabrikam.example/reportserver" & vbCrLf
 
-				sURL = "http://rs014.reports.fabrikam.example/reportserver"
-				' Credentials are attached to the shared WebClient only before this last request.
-				' A check placed after it would send them too.
-				oWC.Credentials = New System.Net.NetworkCredential("Reporting Services", "<reporting-services-password>")
+				sURL = "https://rs014.reports.fabrikam.example/reportserver"
+				' Credentials are attached to the shared WebClient only before this last request,
+				' which goes over https. A check placed after it would send them too. The account
+				' is read from the program's settings (ReportServerUser, ReportServerPassword).
+				oWC.Credentials = New System.Net.NetworkCredential(System.Configuration.ConfigurationManager.AppSettings("ReportServerUser"), System.Configuration.ConfigurationManager.AppSettings("ReportServerPassword"))
 				sResults = oWC.DownloadString(sURL)
 
 				' validate the response - looking for

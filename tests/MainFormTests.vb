@@ -6,6 +6,8 @@
 Public Class MainFormTests
 
 	Private Const StandInProxy As String = "127.0.0.1:18080"
+	' The report server's certificate, which tests/run makes (stubs/certificate) and has Mono trust.
+	Private Shared ReadOnly StandInWeb As String() = {"http=" & StandInProxy, "tls=" & IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/bin/tls/reportserver.pfx")}
 	Private Shared ReadOnly DataHosts As String() = {"127.0.0.100:443", "127.0.0.100:28903", "127.0.0.100:28906", "127.0.0.107:443", "127.0.0.114:28903", "127.0.0.116:443", "127.0.0.116:28903"}
 
 	Shared Sub New()
@@ -194,7 +196,7 @@ Public Class MainFormTests
 	<InlineData("omit=rightaddress", "Failed validating some web services", "Connectivity test failed")>
 	<InlineData(Nothing, "Failed validating all web services", "Connectivity test failed")>
 	Public Sub DataServicesValidateTheWebServicesAndATypedAddress(ByVal standIn As String, ByVal servicesLine As String, ByVal expectedMessage As String)
-		Dim args As String() = If(standIn Is Nothing, DataHosts, DataHosts.Concat({"http=" & StandInProxy, standIn}).Where(Function(a) a <> "").ToArray())
+		Dim args As String() = If(standIn Is Nothing, DataHosts, DataHosts.Concat(StandInWeb).Concat({standIn}).Where(Function(a) a <> "").ToArray())
 		WithStandIn(args,
 			Sub()
 				Using form As Form = OpenForm()
@@ -211,7 +213,7 @@ Public Class MainFormTests
 
 	<Fact>
 	Public Sub EmptyAddressChecksEachFixedAddressThroughItsSetting()
-		WithStandIn(DataHosts.Concat({"http=" & StandInProxy}).ToArray(),
+		WithStandIn(DataHosts.Concat(StandInWeb).ToArray(),
 			Sub()
 				Using form As Form = OpenForm()
 					Dim titles As New List(Of String)
