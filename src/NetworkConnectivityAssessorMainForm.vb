@@ -712,7 +712,7 @@ Public Class NetworkConnectivityAssessorMainForm
 						' resets socketComplete to False. A timeout therefore always reports
 						' failure.
 						Try
-							randomSocket.Shutdown(SocketShutdown.Both)
+							If randomSocket.Connected Then randomSocket.Shutdown(SocketShutdown.Both)
 							randomSocket.Close()
 							randomSocket = Nothing
 
@@ -769,7 +769,7 @@ Public Class NetworkConnectivityAssessorMainForm
 			' The success path has already set randomSocket to Nothing. Any other path still
 			' holding a socket ends here, and errors are ignored so they cannot change the result.
 			If Not IsNothing(randomSocket) Then
-				randomSocket.Shutdown(SocketShutdown.Both)
+				If randomSocket.Connected Then randomSocket.Shutdown(SocketShutdown.Both)
 				randomSocket.Close()
 				randomSocket = Nothing
 			End If

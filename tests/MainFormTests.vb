@@ -144,6 +144,9 @@ Public Class MainFormTests
 			Assert.Contains("Connection FAILED", Find(Of TextBox)(form, "tbResults").Text)
 			Assert.DoesNotContain("proxy", Find(Of TextBox)(form, "tbResults").Text)
 			Assert.Equal(Drawing.Color.Red, Find(Of TextBox)(form, "tbResults").ForeColor)
+			' An empty port box fails the same way.
+			Assert.Equal("Connectivity test failed", CheckHost(form, "Other Services", "127.0.0.1", ""))
+			Assert.Equal(Cursors.Default, form.Cursor)
 		End Using
 	End Sub
 
