@@ -398,7 +398,9 @@ Public Class NetworkConnectivityAssessorMainForm
 			'********************************************************
 
 		Else
-			If Not SocketExists(tbInternetAddress.Text, tbPortNumber.Text) Then
+			' A port box that is empty or holds no whole number fails the check, as a closed port does.
+			Dim iPort As Integer
+			If Not Integer.TryParse(tbPortNumber.Text, iPort) OrElse Not SocketExists(tbInternetAddress.Text, iPort) Then
 
 				' The proxy fallback is tried only for the web ports, matched as exact text. Any
 				' other port or spelling goes straight to failure.
