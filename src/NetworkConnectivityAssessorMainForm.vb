@@ -465,7 +465,7 @@ Public Class NetworkConnectivityAssessorMainForm
 	''' suppressed.
 	''' </summary>
 	Private Function ProcessDataServiceCheck(ByVal sIP As String) As Boolean
-		Dim bFailure As Boolean = True
+		Dim bSuccess As Boolean = True
 		Dim bDataComplete As Boolean = False
 		Dim bData28XXXComplete As Boolean = False
 		Dim bAnalyticsComplete As Boolean = False
@@ -494,7 +494,7 @@ Public Class NetworkConnectivityAssessorMainForm
 				tbResults.Text &= "Data services available for " & sIP & " through extended port 28903 only. "
 			Else
 				tbResults.Text &= "Data services NOT AVAILABLE for " & sIP & " through port 443 or 28903. "
-				bFailure = False
+				bSuccess = False
 			End If
 		End If
 		If bAnalyticsComplete Then
@@ -503,10 +503,9 @@ Public Class NetworkConnectivityAssessorMainForm
 			tbResults.Text &= "Analytic services not available." & vbCrLf
 		End If
 
-		' The value returned is a success flag despite the local's name. It starts True and turns
-		' False only when neither port 443 nor 28903 connects, so one open data port is enough,
-		' and port 28906 never affects it.
-		Return bFailure
+		' The success flag starts True and turns False only when neither port 443 nor 28903
+		' connects, so one open data port is enough, and port 28906 never affects it.
+		Return bSuccess
 
 	End Function
 
