@@ -554,10 +554,10 @@ Public Class NetworkConnectivityAssessorMainForm
 			' caller then resolves it through DNS.
 			Dim arrSplit() As String = ipAddressOrName.Split(New Char() {"."c})
 			If arrSplit.Length = 4 Then
-				b1 = CByte(AscW(ChrW(CInt(arrSplit(0)))))
-				b2 = CByte(AscW(ChrW(CInt(arrSplit(1)))))
-				b3 = CByte(AscW(ChrW(CInt(arrSplit(2)))))
-				b4 = CByte(AscW(ChrW(CInt(arrSplit(3)))))
+				b1 = CByte(arrSplit(0))
+				b2 = CByte(arrSplit(1))
+				b3 = CByte(arrSplit(2))
+				b4 = CByte(arrSplit(3))
 				result = New System.Net.IPHostEntry
 				result.AddressList = New System.Net.IPAddress() {New System.Net.IPAddress(New Byte() {b1, b2, b3, b4})}
 			End If
